@@ -1,0 +1,3 @@
+Imports AAUP_DataAccess
+Public Class BLPunkBusterKicks
+End Class
