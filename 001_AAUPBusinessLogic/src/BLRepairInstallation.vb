@@ -65,7 +65,7 @@ Public Class BLRepairInstallation
         _files.Clear()
 
         Me.gameVersion = gameVersion
-        Me.gameLocation = gameLocation
+        Me.gameLocation = gameLocation.Replace(Path.DirectorySeparatorChar, "\"c)
         Me.fileExtensions = fileExtensions
         Me.folderNames = folderNames
         Me.update = update
@@ -196,6 +196,7 @@ Public Class BLRepairInstallation
 
         For Each filesPath In filesTemp
 
+            filesPath = filesPath.Replace(Path.DirectorySeparatorChar, "\"c)
             Dim fileManip As New FileInfo(filesPath)
             fileManip.IsReadOnly = False
 
@@ -275,7 +276,7 @@ Public Class BLRepairInstallation
 
 
                             'Backuppath darf kein / enthalten
-                            backupPath = backupPath.Replace("/", "-")
+                            If Path.DirectorySeparatorChar = "\"c Then backupPath = backupPath.Replace("/", "-")
 
                             If Directory.Exists(backupPath.Substring(0, backupPath.LastIndexOf("\"))) = False Then
                                 System.IO.Directory.CreateDirectory(backupPath.Substring(0, backupPath.LastIndexOf("\")))

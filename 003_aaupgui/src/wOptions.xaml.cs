@@ -35,7 +35,7 @@ namespace aaup_gui
             try
             {
                 // access to registry subfolder Network and set the corresponding controls
-                RegistryKey configKey = Registry.CurrentUser.OpenSubKey(@"Software\JaldeVex\America's Army Utility Package\Network");
+                RegistryKey configKey = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\CALRELIO-Solutions\America's Army Utility Package\Network");
                 // Convert turns a missing value into false or an empty string; if the key itself
                 // is missing, OpenSubKey gives null, the next call throws, and the catch leaves
                 // the form at its defaults.
@@ -62,7 +62,7 @@ namespace aaup_gui
         private void btnSave_Click(object sender, RoutedEventArgs e)
         {
             // create the subfolder Network (there's no other way)
-            RegistryKey networkKey = Registry.CurrentUser.CreateSubKey(@"Software\JaldeVex\America's Army Utility Package\Network");
+            RegistryKey networkKey = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\CALRELIO-Solutions\America's Army Utility Package\Network");
 
             // Load all values from the controlls to the corresponding registry keys
             networkKey.SetValue("useProxy", this.cbUseProxy.IsChecked.Value);       // this is not null (CheckBox with bool)
@@ -76,7 +76,7 @@ namespace aaup_gui
             if (passwordBox.Password != string.Empty)
             {
                 // get the entropy key for the encryption from the register
-                RegistryKey configKey = Registry.CurrentUser.CreateSubKey(@"Software\JaldeVex\America's Army Utility Package");
+                RegistryKey configKey = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\CALRELIO-Solutions\America's Army Utility Package");
                 byte[] entropy = (byte[])configKey.GetValue("entropy");
                 configKey.Close();
 
