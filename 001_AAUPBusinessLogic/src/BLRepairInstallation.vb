@@ -196,7 +196,7 @@ Public Class BLRepairInstallation
 
         For Each filesPath In filesTemp
 
-            filesPath = filesPath.Replace(Path.DirectorySeparatorChar, "\"c)
+            If Path.DirectorySeparatorChar <> "\"c Then filesPath = filesPath.Replace("\" & Path.DirectorySeparatorChar, "\").Replace(Path.DirectorySeparatorChar, "\"c)
             Dim fileManip As New FileInfo(filesPath)
             fileManip.IsReadOnly = False
 
