@@ -75,7 +75,9 @@ Public Class BusinessLogicTests
         Dim repair As New BLRepairInstallation()
         Dim done As New ManualResetEvent(False)
         Dim statuses As New Concurrent.ConcurrentBag(Of String)
+        Dim progress As New Concurrent.ConcurrentBag(Of Integer)
         AddHandler repair.RepairReportStatus, Sub(status) statuses.Add(status)
+        AddHandler repair.RepairReportProgress, Sub(percent) progress.Add(percent)
         AddHandler repair.GlobalComplete, Sub() done.Set()
         repair.RepairInstallation(location, "2.8.4.0", New ArrayList From {".ini", ".log"}, New ArrayList From {"pbsetup"}, False)
         Assert.True(done.WaitOne(60000))
@@ -85,6 +87,22 @@ Public Class BusinessLogicTests
         Assert.False(IO.File.Exists(location & "System/custom.dat"))
         Assert.True(IO.File.Exists(location & "System/User.ini"))
         Assert.Contains(statuses, Function(s) s.StartsWith("Backing up file") AndAlso s.Contains("custom.dat"))
+        Assert.Contains(100, progress)
+        Dim records As String = IO.File.ReadAllText(StandIn.StubsPath("records.log"))
+        Assert.Contains("download" & vbTab & New ClassLibrary_MD5.BLMD5().MD5CalcFile(location & "System/Core.u") & vbTab & "22" & vbTab & "2.8.4.0", records)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateModeFetchesTheLatestVersionsFiles()
+        Dim location As String = StandIn.LayOutGame("2.8.4.0")
+        Dim repair As New BLRepairInstallation()
+        Dim done As New ManualResetEvent(False)
+        AddHandler repair.GlobalComplete, Sub() done.Set()
+        repair.RepairInstallation(location, New BLMain().GetLatestVersion(), New ArrayList(), New ArrayList(), True)
+        Assert.True(done.WaitOne(60000))
+        For Each name As String In {"Maps/Pipeline.aao", "Maps/Bridge.aao", "System/Core.u", "System/Engine.u"}
+            Assert.Equal(IO.File.ReadAllText(StandIn.DataPath("files/game/2.8.5/" & name)), IO.File.ReadAllText(location & name))
+        Next
     End Sub
 
     <Fact>
@@ -96,6 +114,7 @@ Public Class BusinessLogicTests
         Thread.Sleep(3000)
         Assert.Contains("armyops", IO.File.ReadAllText(location & "System/started.log"))
         Assert.Contains("pbsetup armyops", IO.File.ReadAllText(location & "pbsetup/started.log"))
+        Assert.Equal("2.8.5", main.GetInstalledGameVersion())
         Assert.True(main.gameVersionCheck())
     End Sub
 
