@@ -30,6 +30,8 @@ Public Class DAProxy
                 proxyPassword = CType(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\CALRELIO-Solutions\America's Army Utility Package\Network", "proxyPassword", Nothing), Byte())
 
                 ToReturn = New WebProxy(proxyHost, proxyPort)
+                ' Set first: this setter replaces Credentials with the default ones.
+                ToReturn.UseDefaultCredentials = True
 
                 If (proxyPassword.Length <> 0) Then
                     ' The entropy must match the one used when protecting. CurrentUser scope means
@@ -44,8 +46,6 @@ Public Class DAProxy
                         )) _
                     )
                 End If
-
-                ToReturn.UseDefaultCredentials = True
 
             Catch ex As Exception
 

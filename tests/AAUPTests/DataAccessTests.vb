@@ -45,6 +45,7 @@ Public Class DataAccessTests
             Assert.Throws(Of Net.WebException)(Function() main.NetworkStatus())
             Assert.Throws(Of Net.WebException)(Function() main.GetDownloads())
             Assert.Equal({"POST http://services.test/main HTTP/1.1", "POST http://services.test/private HTTP/1.1"}, requestLines.Result)
+            Assert.Equal("proxypass", New DAProxy().Proxy().Credentials.GetCredential(New Uri("http://services.test/"), "Basic").Password)
         Finally
             settings(names(0)) = urls(0)
             settings(names(1)) = urls(1)
