@@ -32,10 +32,11 @@ Public Class DataAccessTests
         settings(names(0)) = "http://services.test/main"
         settings(names(1)) = "http://services.test/private"
         ' Saved as wOptions.btnSave_Click saves it.
-        Dim network As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\CALRELIO-Solutions\America's Army Utility Package\Network")
+        Const appKey As String = "SOFTWARE\CALRELIO-Solutions\America's Army Utility Package"
+        Dim network As RegistryKey = Registry.CurrentUser.CreateSubKey(appKey & "\Network")
         Try
             Dim entropy As Byte() = {1, 2, 3, 4}
-            Registry.CurrentUser.CreateSubKey("SOFTWARE\CALRELIO-Solutions\America's Army Utility Package").SetValue("entropy", entropy)
+            Registry.CurrentUser.CreateSubKey(appKey).SetValue("entropy", entropy)
             network.SetValue("useProxy", True)
             network.SetValue("proxyHost", "127.0.0.1")
             network.SetValue("proxyPort", CType(listener.LocalEndpoint, Net.IPEndPoint).Port.ToString())
@@ -49,7 +50,7 @@ Public Class DataAccessTests
         Finally
             settings(names(0)) = urls(0)
             settings(names(1)) = urls(1)
-            Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\CALRELIO-Solutions\America's Army Utility Package\Network")
+            Registry.CurrentUser.DeleteSubKeyTree(appKey & "\Network")
             listener.Stop()
         End Try
     End Sub
