@@ -138,7 +138,8 @@ static class StubServer
                     string relative = f.Substring(root.Length).Replace(Path.DirectorySeparatorChar, '/');
                     return new XElement("file", new XElement("name", Path.GetFileName(f)), new XElement("location", relative.Replace('/', '\\')),
                         new XElement("url", host + "/files/game/" + p["version"] + relative), new XElement("md5", Md5(f)));
-                })).ToString();
+                }).Append(new XElement("file", new XElement("name", "armyops.exe"), new XElement("location", @"\System\armyops.exe"),
+                    new XElement("url", host + "/files/armyops.exe"), new XElement("md5", Md5(ExePath))))).ToString();
             case "access/GetU": return (string)Data("access.xml").Attribute("user");
             case "access/GetP": return (string)Data("access.xml").Attribute("password");
             case "deploy/GetUpdateInfo":
@@ -202,7 +203,7 @@ static class StubServer
     static void ServeFile(HttpListenerContext context, string relative)
     {
         HttpListenerResponse response = context.Response;
-        string file = FilePath(relative);
+        string file = relative == "armyops.exe" ? ExePath : FilePath(relative);
         if (relative.Contains("..") || !File.Exists(file))
         {
             response.StatusCode = 404;

@@ -86,6 +86,7 @@ Public Class BusinessLogicTests
         Assert.Equal(IO.File.ReadAllText(StandIn.DataPath("files/game/2.8.4.0/System/Core.u")), IO.File.ReadAllText(location & "System/Core.u"))
         Assert.False(IO.File.Exists(location & "System/custom.dat"))
         Assert.True(IO.File.Exists(location & "System/User.ini"))
+        Assert.True(IO.File.Exists(location & "System/armyops.exe"))
         Assert.Contains(statuses, Function(s) s.StartsWith("Backing up file") AndAlso s.Contains("custom.dat"))
         Assert.Contains(100, progress)
         Dim records As String = IO.File.ReadAllText(StandIn.StubsPath("records.log"))
