@@ -64,10 +64,11 @@ Public Class DAFormatData
                         ' is to search for 'down' as a value.
 
                         For i = 0 To subNode.Attributes.Count - 1
-                            ' The match ignores case. down keeps only the last attribute's result.
+                            ' The match ignores case, and the first match decides.
                             If subNode.Attributes.Item(i).Value.ToString.ToLower = "down" Or subNode.Attributes.Item(i).Value.ToString.ToLower = "timeout" Then
                                 toRemove.Add(subNode)
                                 down = True
+                                Exit For
                             Else
                                 down = False
                             End If
@@ -81,9 +82,11 @@ Public Class DAFormatData
                                 ' A single blank or whitespace-only child drops the whole server.
                                 If Trim(subSubNode.InnerText) = "" Or subSubNode.InnerText = Nothing Then
 
-                                    node.RemoveChild(subNode)
+                                    toRemove.Add(subNode)
+                                    Exit For
                                 ElseIf subSubNode.Name = "rules" Then
                                     ' add an element named after each rule
+                                    doc = Nothing
                                     For Each rule As Xml.XmlNode In subSubNode.ChildNodes
 
                                         If rule.Name = "rule" Then
@@ -95,10 +98,13 @@ Public Class DAFormatData
                                             ' The new element is not named "rule", so the loop
                                             ' skips it.
                                             subSubNode.InsertAfter(newRules, rule)
+                                            ' The rule before this one is removed now; removing
+                                            ' this one would end the loop.
+                                            If doc IsNot Nothing Then subSubNode.RemoveChild(doc)
                                             doc = rule
                                         End If
                                     Next
-                                    subSubNode.RemoveChild(doc)
+                                    If doc IsNot Nothing Then subSubNode.RemoveChild(doc)
 
                                 End If
 

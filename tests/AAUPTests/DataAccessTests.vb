@@ -67,6 +67,11 @@ Public Class DataAccessTests
         Assert.Null(servers.SelectSingleNode("//rule"))
         Dim blank As System.Xml.XmlDocument = New DAFormatData().ReformatXmlDocument("<servers><server status=""up""><name> </name></server></servers>")
         Assert.Null(blank.SelectSingleNode("//server"))
+        Dim later As System.Xml.XmlDocument = New DAFormatData().ReformatXmlDocument(
+            "<servers><server status=""up""><name/><host/></server><server status=""down"" region=""eu""><name>d</name></server>" &
+            "<server status=""up""><name>e</name></server></servers>")
+        Assert.Equal("e", later.SelectSingleNode("/servers/server/name").InnerText)
+        Assert.Equal(1, later.SelectNodes("/servers/server").Count)
     End Sub
 
 End Class
