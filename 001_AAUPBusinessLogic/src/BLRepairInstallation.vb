@@ -53,6 +53,7 @@ Public Class BLRepairInstallation
 
     Sub New()
         _downloadFile.Interval = 250
+        _downloadFile.AutoReset = False
     End Sub
 
     Public Function RepairInstallation(ByVal gameLocation As String, ByVal gameVersion As String, ByVal fileExtensions As ArrayList, ByVal folderNames As ArrayList, ByVal update As Boolean) As Boolean
@@ -203,7 +204,7 @@ Public Class BLRepairInstallation
             Try
 
                 fileMD5 = _objBLMD5.MD5CalcFile(filesPath)
-                localPath = filesPath.Remove(0, gameLocation.Length - 1).ToLower
+                localPath = filesPath.Remove(0, If(filesPath.Contains("VirtualStore"), _objBLVirtualization.Rewrite(gameLocation), gameLocation).Length - 1).ToLower
 
                 For counter2 = 0 To _dvData.Count - 1
 
@@ -323,6 +324,7 @@ Public Class BLRepairInstallation
     End Sub
 
     Private Sub bgrLongProcess_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwCalcMD5.RunWorkerCompleted
+        If e.Error IsNot Nothing Then RaiseEvent RepairError(e.Error)
         _completedCheckingFiles = True
     End Sub
 

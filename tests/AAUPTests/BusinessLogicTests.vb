@@ -91,6 +91,13 @@ Public Class BusinessLogicTests
         Assert.Contains(100, progress)
         Dim records As String = IO.File.ReadAllText(StandIn.StubsPath("records.log"))
         Assert.Contains("download" & vbTab & New ClassLibrary_MD5.BLMD5().MD5CalcFile(location & "System/Core.u") & vbTab & "22" & vbTab & "2.8.4.0", records)
+
+        ' A version the service does not know fails the file check, and the failure is reported.
+        Dim failed As New BLRepairInstallation()
+        Dim failure As New ManualResetEvent(False)
+        AddHandler failed.RepairError, Sub(ex) failure.Set()
+        failed.RepairInstallation(location, "0.0", New ArrayList(), New ArrayList(), False)
+        Assert.True(failure.WaitOne(30000))
     End Sub
 
     <Fact>
