@@ -148,6 +148,7 @@ namespace aaup_gui
             }
             catch (Exception ex)
             {
+                filedownloadFailed = true;
                 handleException(ex);
             }
 
@@ -194,6 +195,7 @@ namespace aaup_gui
                     handleException(ex);
                 }
             }
+            allowClose = true;
             this.Close();
         }
 

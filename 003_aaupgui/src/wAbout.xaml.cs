@@ -17,8 +17,8 @@ namespace aaup_gui
             InitializeComponent();
 
             RegistryKey baseKey = Registry.LocalMachine.OpenSubKey(@"Software\JaldeVex\America's Army Utility Package");
-            this.lblVersion.Content = baseKey.GetValue("Version").ToString();
-            baseKey.Close();
+            this.lblVersion.Content = baseKey?.GetValue("Version")?.ToString();
+            baseKey?.Close();
 
         }
         #endregion //Constructors

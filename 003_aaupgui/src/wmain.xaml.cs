@@ -622,13 +622,14 @@ namespace aaup_gui
         private void btnCancel_Click(object sender, RoutedEventArgs e)
         {
             // Only the downloader's downloadCancelled flag is set here; the worker is not stopped
-            // by this method. The buttons are re-enabled so that the same target can be started
-            // again, at which point btnDownload_Click's existence check offers to resume.
+            // by this method. The buttons are re-enabled once the worker has stopped, here or by
+            // bw_RunWorkerCompleted, so that the same target can be started again, at which point
+            // btnDownload_Click's existence check offers to resume.
             objWebFileDownloader.downloadCancelled = true;
             new FXMessageManager().Show("The download has been cancelled, you may resume it at a later time", Settings.Default.appName, MessageBoxButton.OK, MessageBoxImage.Information);
             lblDownloadProgress.Content = "Download cancelled";
-            btnBrowse.IsEnabled = true;
-            btnDownload.IsEnabled = true;
+            btnBrowse.IsEnabled = !bw.IsBusy;
+            btnDownload.IsEnabled = !bw.IsBusy;
             
         }
 
@@ -1084,6 +1085,7 @@ namespace aaup_gui
                 }
                 else
                 {
+                    cmbKickMessages.ItemsSource = kickMessages;
                     new FXMessageManager().Show("No kick messages found", Settings.Default.appName, MessageBoxButton.OK, MessageBoxImage.Information);
                 }
             }

@@ -47,7 +47,7 @@ namespace aaup_gui.Themes
             bool flag = false;
             App.Current.EnsureMergedDictionaries();
             // The loop does not stop at a match, so with duplicate names the last match wins.
-            foreach (FXTheme theme in this.themes)
+            foreach (FXTheme theme in this.Themes)
             {
                 if (this.activeTheme == theme.Name)
                 {
