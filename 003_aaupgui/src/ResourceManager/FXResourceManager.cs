@@ -39,7 +39,7 @@ namespace aaup_gui.ResourceManager
         /// An Assembly is used as is, a Type yields its declaring assembly, and any other object
         /// yields the assembly of its runtime type; a null argument throws in the last branch.
         /// </summary>
-        private static Assembly GetSateliteAssembly(object o)
+        private static Assembly GetAssembly(object o)
         {
             Assembly assembly;
             if (o is Assembly)
@@ -59,7 +59,7 @@ namespace aaup_gui.ResourceManager
 
         public string GetComponentName(object o)
         {
-            Assembly assembly = GetSateliteAssembly(o);
+            Assembly assembly = GetAssembly(o);
             // Assembly.ToString gives the full display name, which LoadObject uses as the
             // component part of a pack URI.
             return assembly.ToString();
@@ -67,7 +67,7 @@ namespace aaup_gui.ResourceManager
 
         public System.Resources.ResourceManager GetFileResourceManager(object o)
         {
-            Assembly assembly = GetSateliteAssembly(o);
+            Assembly assembly = GetAssembly(o);
             // WPF compiles loose resources into a container named after the assembly plus ".g";
             // for a module "Foo.dll" the suffix is dropped case-insensitively and the base name
             // becomes "Foo.g".
@@ -77,7 +77,6 @@ namespace aaup_gui.ResourceManager
                 name = name.Substring(0, name.Length - 4);
             }
             name = name + ".g";
-			System.Resources.ResourceManager manager2;
 			// Lookup and insertion happen under one lock, so two threads asking for the same base
 			// name share a single manager.
 			lock (this.cache)
@@ -95,25 +94,24 @@ namespace aaup_gui.ResourceManager
 					};
 					this.cache[name] = manager;
 				}
-				manager2 = manager;
+				return manager;
 			}
-			return manager2;
 		}
 
 		public System.Resources.ResourceManager GetResourceManager<T>(Assembly resourceAssembly)
 		{
-			string str;
-			string str2 = resourceAssembly.GetName().Name;
+			string baseName;
+			string assemblyName = resourceAssembly.GetName().Name;
 			// The type argument only selects a table named after the assembly's simple name:
 			// Exception gives "<name>.ExceptionsTable", string gives "<name>.StringsTable", Image
 			// gives "<name>.ImagesTable", and any other type throws before the cache is touched.
 			if (typeof(T) == typeof(Exception))
 			{
-				str = string.Format("{0}.ExceptionsTable", str2);
+				baseName = string.Format("{0}.ExceptionsTable", assemblyName);
 			}
-			else if ((typeof(T) == typeof(string)) || (typeof(T) == typeof(string)))
+			else if (typeof(T) == typeof(string))
 			{
-				str = string.Format("{0}.StringsTable", str2);
+				baseName = string.Format("{0}.StringsTable", assemblyName);
 			}
 			else
 			{
@@ -121,25 +119,23 @@ namespace aaup_gui.ResourceManager
 				{
 					throw new NotSupportedException("Only Exceptions, Strings, Images and Icons are supported.");
 				}
-				str = string.Format("{0}.ImagesTable", str2);
+				baseName = string.Format("{0}.ImagesTable", assemblyName);
 			}
-			System.Resources.ResourceManager manager2;
 			lock (this.cache)
 			{
 				System.Resources.ResourceManager manager = null;
-				if (this.cache.ContainsKey(str))
+				if (this.cache.ContainsKey(baseName))
 				{
-					manager = this.cache[str];
+					manager = this.cache[baseName];
 				}
 				if (manager == null)
 				{
 					// Unlike the file manager, keys here are matched case-sensitively.
-					manager = new System.Resources.ResourceManager(str, resourceAssembly);
-					this.cache[str] = manager;
+					manager = new System.Resources.ResourceManager(baseName, resourceAssembly);
+					this.cache[baseName] = manager;
 				}
-				manager2 = manager;
+				return manager;
 			}
-			return manager2;
 		}
 
 		private object LoadObject(object o, string name)
@@ -166,12 +162,12 @@ namespace aaup_gui.ResourceManager
 			{
 				// An unknown key gives a null stream, and null is returned without building an
 				// image.
-				Stream objectValue = (Stream)fileResourceManager.GetObject(name);
-				if (objectValue != null)
+				Stream stream = (Stream)fileResourceManager.GetObject(name);
+				if (stream != null)
 				{
 					image = new BitmapImage();
 					image.BeginInit();
-					image.StreamSource = objectValue;
+					image.StreamSource = stream;
 					image.EndInit();
 					// Freezing makes the bitmap read-only so it can be shared and used from other
 					// threads.
@@ -194,11 +190,11 @@ namespace aaup_gui.ResourceManager
 			System.Resources.ResourceManager fileResourceManager = this.GetFileResourceManager(o);
 			// Passes the current UI culture explicitly and, unlike GetImageSourceCore, lets
 			// resource manager exceptions propagate.
-			Stream objectValue = (Stream)fileResourceManager.GetObject(key, Thread.CurrentThread.CurrentUICulture);
-			if (objectValue != null)
+			Stream stream = (Stream)fileResourceManager.GetObject(key, Thread.CurrentThread.CurrentUICulture);
+			if (stream != null)
 			{
-				byte[] buffer = new byte[objectValue.Length];
-				objectValue.Read(buffer, 0, buffer.Length);
+				byte[] buffer = new byte[stream.Length];
+				stream.Read(buffer, 0, buffer.Length);
 				return buffer;
 			}
 			return null;
@@ -209,12 +205,12 @@ namespace aaup_gui.ResourceManager
 			key = key.ToLower(CultureInfo.InvariantCulture);
 			key = key.Replace(@"\", "/");
 			System.Resources.ResourceManager fileResourceManager = this.GetFileResourceManager(o);
-			Stream objectValue = (Stream)fileResourceManager.GetObject(key, Thread.CurrentThread.CurrentUICulture);
-			if (objectValue == null)
+			Stream stream = (Stream)fileResourceManager.GetObject(key, Thread.CurrentThread.CurrentUICulture);
+			if (stream == null)
 			{
 				return null;
 			}
-			return new Cursor(objectValue);
+			return new Cursor(stream);
 		}
 
 		public DataTemplate GetDataTemplate(object o, string name)
@@ -222,26 +218,22 @@ namespace aaup_gui.ResourceManager
 			ResourceDictionary dictionary = (ResourceDictionary)this.LoadObject(o, name);
 			// The root must be a ResourceDictionary or the cast throws; a missing "root" key gives
 			// null.
-			DataTemplate template = (DataTemplate)dictionary["root"];
-			return template;
+			return (DataTemplate)dictionary["root"];
 		}
 
 		public DrawingImage GetDrawingImage(object o, string name)
 		{
-			DrawingImage image = (DrawingImage)this.LoadObject(o, name);
-			return image;
+			return (DrawingImage)this.LoadObject(o, name);
 		}
 
 		public FrameworkElement GetElement(object o, string name)
 		{
-			FrameworkElement element = (FrameworkElement)this.LoadObject(o, name);
-			return element;
+			return (FrameworkElement)this.LoadObject(o, name);
 		}
 
 		public ImageSource GetImageSource(object o, string name)
 		{
-			ImageSource source = this.GetImageSourceCore(o, name);
-			return source;
+			return this.GetImageSourceCore(o, name);
 		}
 
 		public Image GetImage(object o, string name)
@@ -260,20 +252,19 @@ namespace aaup_gui.ResourceManager
 
         public Model3DGroup GetModel3DGroup(object o, string name)
 		{
-			Model3DGroup group = (Model3DGroup)this.LoadObject(o, name);
-			return group;
+			return (Model3DGroup)this.LoadObject(o, name);
 		}
 
 		public ResourceDictionary GetResourceDictionary(object o, string name)
 		{
 			// A FrameworkElement root supplies its Resources; any other root type gives null.
-			object obj2 = this.LoadObject(o, name);
-			ResourceDictionary dictionary = obj2 as ResourceDictionary;
+			object root = this.LoadObject(o, name);
+			ResourceDictionary dictionary = root as ResourceDictionary;
 			if (dictionary != null)
 			{
 				return dictionary;
 			}
-			FrameworkElement element = obj2 as FrameworkElement;
+			FrameworkElement element = root as FrameworkElement;
 			if (element != null)
 			{
 				return element.Resources;
@@ -285,28 +276,27 @@ namespace aaup_gui.ResourceManager
 		{
 			Control control = (Control)this.LoadObject(o, name);
             // The root must be a Control or the cast throws; a Tag that is not a Style gives null.
-            System.Windows.Style tag = control.Tag as System.Windows.Style;
-			return tag;
+            return control.Tag as System.Windows.Style;
 		}
 
 		public string GetString(object o, string key)
 		{
 			// A missing key and an empty value both come back as an empty string, never null; a
 			// missing StringsTable still throws from the resource manager.
-			string str = this.GetResourceManager<string>(GetSateliteAssembly(o)).GetString(key);
-			if (!string.IsNullOrEmpty(str))
+			string value = this.GetResourceManager<string>(GetAssembly(o)).GetString(key);
+			if (!string.IsNullOrEmpty(value))
 			{
-				return str;
+				return value;
 			}
 			return string.Empty;
 		}
 
 		public string GetExceptionMessage(object o, string key)
 		{
-			string str = this.GetResourceManager<Exception>(GetSateliteAssembly(o)).GetString(key);
-			if (!string.IsNullOrEmpty(str))
+			string value = this.GetResourceManager<Exception>(GetAssembly(o)).GetString(key);
+			if (!string.IsNullOrEmpty(value))
 			{
-				return str;
+				return value;
 			}
 			return string.Empty;
 		}
@@ -314,10 +304,10 @@ namespace aaup_gui.ResourceManager
 		public string GetString(object o, string key, CultureInfo info)
 		{
 			// Looks the key up for the given culture instead of the current UI culture.
-			string str = this.GetResourceManager<string>(GetSateliteAssembly(o)).GetString(key, info);
-			if (!string.IsNullOrEmpty(str))
+			string value = this.GetResourceManager<string>(GetAssembly(o)).GetString(key, info);
+			if (!string.IsNullOrEmpty(value))
 			{
-				return str;
+				return value;
 			}
 			return string.Empty;
 		}
@@ -326,35 +316,35 @@ namespace aaup_gui.ResourceManager
 		{
 			// Typed objects always come from the ImagesTable, whatever T is; T only drives the
 			// type check below.
-			System.Resources.ResourceManager manager = this.GetResourceManager<Image>(GetSateliteAssembly(o));
-			object obj2;
+			System.Resources.ResourceManager manager = this.GetResourceManager<Image>(GetAssembly(o));
+			object resource;
 			try
 			{
-				obj2 = manager.GetObject(key);
+				resource = manager.GetObject(key);
 			}
 			catch (MissingManifestResourceException)
 			{
 				// A missing ImagesTable is treated like a missing key and returns null.
 				return default(T);
 			}
-			if (obj2 == null)
+			if (resource == null)
 			{
 				return default(T);
 			}
-			if (!(obj2 is T))
+			if (!(resource is T))
 			{
 				// A key that exists but holds another type is an error, unlike a missing key.
 				throw new ArgumentException("Expected resource with key " + key + " was not of type " + typeof(T).FullName);
 			}
-			return (T)obj2;
+			return (T)resource;
 		}
 
 		public ResourceDictionary GetExternalResourceDictionary(string xamlFilename, CultureInfo culture)
 		{
-			string str = string.Empty;
+			string cultureSuffix = string.Empty;
 			if (culture != null)
 			{
-				str = "." + culture.Name;
+				cultureSuffix = "." + culture.Name;
 			}
 			if (Path.HasExtension(xamlFilename))
 			{
@@ -363,7 +353,7 @@ namespace aaup_gui.ResourceManager
 			}
 			try
 			{
-				string uriString = string.Format("pack://siteoforigin:,,,/{0}{1}.xaml", xamlFilename, (culture != null) ? str : string.Empty);
+				string uriString = string.Format("pack://siteoforigin:,,,/{0}{1}.xaml", xamlFilename, cultureSuffix);
 				Uri requestUri = new Uri(uriString, UriKind.Absolute);
 				XamlReader reader = new XamlReader();
 				StreamResourceInfo remoteStream = Application.GetRemoteStream(requestUri);
