@@ -122,7 +122,7 @@ Public Class BLSystemInformation
         End Get
     End Property
 
-    Public ReadOnly Property IsDepAvailalble() As String
+    Public ReadOnly Property IsDepAvailable() As String
         Get
             Return _depAvailable
         End Get

@@ -34,7 +34,7 @@ namespace aaup_gui
 
         private void FXWindow_Loaded(object sender, RoutedEventArgs e)
         {
-            objWebFileDownloader.AmountDownloadedChanged += new BLWebFileDownloader.AmountDownloadedChangedEventHandler(AmmountDownloadChanged);
+            objWebFileDownloader.AmountDownloadedChanged += new BLWebFileDownloader.AmountDownloadedChangedEventHandler(AmountDownloadChanged);
             objWebFileDownloader.FileDownloadSizeObtained += new BLWebFileDownloader.FileDownloadSizeObtainedEventHandler(FileDownloadSizeObtainedEventHandler);
             objWebFileDownloader.FileDownloadFailed += new BLWebFileDownloader.FileDownloadFailedEventHandler(objWebFileDownloader_FileDownloadFailed);
             Assembly assembly = Assembly.GetEntryAssembly();
@@ -121,16 +121,7 @@ namespace aaup_gui
         {
             this.lblStatus.Dispatcher.BeginInvoke(DispatcherPriority.Normal, new DispatcherOperationCallback(delegate(object arg)
             {
-                // declare variables to store message data
-                string message;
-                string title;
-
-                // store message data
-                message = ex.Message;
-                title = Properties.Settings.Default.appName;
-
-                FXMessageManager m = new FXMessageManager();
-                m.Show(message, title, MessageBoxButton.OK, MessageBoxImage.Error);
+                new FXMessageManager().Show(ex.Message, Properties.Settings.Default.appName, MessageBoxButton.OK, MessageBoxImage.Error);
                 return null;
             }), null);
         }
@@ -203,7 +194,7 @@ namespace aaup_gui
         /// Updating the progress bar while the file is being downloaded
         /// </summary>
         /// <param name="iNewProgress"></param>
-        public void AmmountDownloadChanged(long iNewProgress)
+        public void AmountDownloadChanged(long iNewProgress)
         {
             this.pbUpdateDownloadProgress.Dispatcher.BeginInvoke(DispatcherPriority.Normal, new DispatcherOperationCallback(delegate(object arg)
             {
@@ -254,16 +245,12 @@ namespace aaup_gui
         /// <returns></returns>
         private string GetFileNameFromURL(string url) 
         {
-            string file;
-
             if (url.IndexOf("/") == -1)
             {
                 return String.Empty;
             }
 
-            file = (@"\" + url.Substring(url.LastIndexOf("/") + 1));
-
-            return file;
+            return @"\" + url.Substring(url.LastIndexOf("/") + 1);
         }
         #endregion
     }

@@ -166,8 +166,8 @@ namespace aaup_gui
             t.Start();
 
             //bind events for file download
-            objWebFileDownloader.AmountDownloadedChanged += new BLWebFileDownloader.AmountDownloadedChangedEventHandler(AmmountDownloadChanged);
-            // FileDownloadSizeObtained sets the progress-bar scale that AmmountDownloadChanged
+            objWebFileDownloader.AmountDownloadedChanged += new BLWebFileDownloader.AmountDownloadedChangedEventHandler(AmountDownloadChanged);
+            // FileDownloadSizeObtained sets the progress-bar scale that AmountDownloadChanged
             // later reports against, so both are wired before any download can start.
             objWebFileDownloader.FileDownloadSizeObtained += new BLWebFileDownloader.FileDownloadSizeObtainedEventHandler(FileDownloadSizeObtainedEventHandler);
             objWebFileDownloader.FileDownloadComplete += new BLWebFileDownloader.FileDownloadCompleteEventHandler(FileDownloadCompleteEventHandler);
@@ -653,7 +653,7 @@ namespace aaup_gui
             btnDownload.IsEnabled = true;
         }
 
-        public void AmmountDownloadChanged(long iNewProgress)
+        public void AmountDownloadChanged(long iNewProgress)
         {
             // The bar counts half-bytes to match the Maximum set in
             // FileDownloadSizeObtainedEventHandler, and the label doubles Maximum back to a byte
@@ -734,7 +734,7 @@ namespace aaup_gui
             lblOsInstallDate.Content = objSystemInfo.GetOperatingSystemInstallDate;
             lblOsUpTime.Content = objSystemInfo.GetOperatingSystemUpTime;
             lblSysProcesses.Content = objSystemInfo.GetProcessCount;
-            lblDepAvailable.Content = objSystemInfo.IsDepAvailalble;
+            lblDepAvailable.Content = objSystemInfo.IsDepAvailable;
             lblDep32.Content = objSystemInfo.IsDepEnabled32Apps;
             lblDepDrivers.Content = objSystemInfo.IsDepEnabledDrivers;
             lblCpuName.Content = objSystemInfo.GetCpuName;

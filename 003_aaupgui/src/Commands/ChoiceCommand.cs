@@ -21,8 +21,7 @@ namespace aaup_gui.Commands
 
 		public ChoiceCommand(ButtonCommandHandler commandHandler, bool isDefault, bool isCancel, string label, string automationId, MessageChoice result)
 		{
-			// Combining with the still-null field simply yields the given handler.
-			this.commandHandler = (ButtonCommandHandler)Delegate.Combine(this.commandHandler, commandHandler);
+			this.commandHandler = commandHandler;
 			this.isDefault = isDefault;
 			this.isCancel = isCancel;
 			this.label = label;

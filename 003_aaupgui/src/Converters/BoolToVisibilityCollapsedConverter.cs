@@ -28,7 +28,7 @@ namespace aaup_gui.Converters
         public object Convert(object o, Type targetType, object parameter,
                               CultureInfo culture)
         {
-            Visibility collapsed = Visibility.Collapsed;
+            Visibility visibility = Visibility.Collapsed;
             // A boxed bool? is boxed as a plain bool, so this branch catches every boolean; null
             // or non-boolean input ends as Collapsed. Example: InvertBoolean true and input true
             // gives true ^ true = false, so Collapsed.
@@ -36,15 +36,15 @@ namespace aaup_gui.Converters
             {
                 if (((bool?)o).Value ^ invertBoolean)
                 {
-                    collapsed = Visibility.Visible;
+                    visibility = Visibility.Visible;
                 }
-                return collapsed;
+                return visibility;
             }
             if (o is bool && (((bool)o) ^ invertBoolean))
             {
-                collapsed = Visibility.Visible;
+                visibility = Visibility.Visible;
             }
-            return collapsed;
+            return visibility;
         }
 
         public object ConvertBack(object o, Type targetType,

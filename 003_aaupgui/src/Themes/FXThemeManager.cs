@@ -12,14 +12,11 @@ namespace aaup_gui.Themes
 {
     public class FXThemeManager : IThemeManager
     {
-        // Fields
         private IThemeCollection themes;
         private string activeTheme;
 
-        // Events
         public event EventHandler ThemeChanged;
 
-        // Methods
         public void NextTheme()
         {
             // Picks the theme after the active one, wrapping to the first: with themes A, B, C and
@@ -44,7 +41,7 @@ namespace aaup_gui.Themes
 
         public void UpdateActiveTheme()
         {
-            bool flag = false;
+            bool applied = false;
             App.Current.EnsureMergedDictionaries();
             // The loop does not stop at a match, so with duplicate names the last match wins.
             foreach (FXTheme theme in this.Themes)
@@ -52,17 +49,17 @@ namespace aaup_gui.Themes
                 if (this.activeTheme == theme.Name)
                 {
                     App.Current.Resources.MergedDictionaries[0] = theme.ResourceDictionary;
-                    flag = true;
+                    applied = true;
                 }
             }
             // An unknown but non-empty name falls back to the first theme; an empty name or no
             // themes leaves an empty dictionary in the slot.
-            if (!flag && (!string.IsNullOrEmpty(this.activeTheme) && (this.themes.Count != 0)))
+            if (!applied && (!string.IsNullOrEmpty(this.activeTheme) && (this.themes.Count != 0)))
             {
                 App.Current.Resources.MergedDictionaries[0] = this.themes[0].ResourceDictionary;
-                flag = true;
+                applied = true;
             }
-            if (!flag)
+            if (!applied)
             {
                 App.Current.Resources.MergedDictionaries[0] = new ResourceDictionary();
             }
@@ -77,7 +74,6 @@ namespace aaup_gui.Themes
             }
         }
 
-        // Properties
         public string ActiveTheme
         {
             get
