@@ -9,8 +9,7 @@ Public Class BLNews
     End Sub
     Public Function GetAANews() As String
         Dim output As String
-        Dim rssAA As New DataView
-        rssAA = _objDAMain.GetAANews
+        Dim rssAA As DataView = _objDAMain.GetAANews
         Dim itemCounter As Integer
         output = "<html><head><title>America's Army News</title>"
         output = output + "<style type=""text/css""><!--_"
@@ -49,8 +48,7 @@ Public Class BLNews
 
     Public Function GetAAUPNews() As String
         Dim output As String
-        Dim rssAAUP As New DataView
-        rssAAUP = _objDAMain.GetAAUPNews
+        Dim rssAAUP As DataView = _objDAMain.GetAAUPNews
         Dim itemCounter As Integer
         output = "<html><head><title>America's Army News</title>"
         output = output + "<script type=""text/javascript"" src=""http://scripts.example/lightbox2.04/js/prototype.js""></script>"

@@ -86,7 +86,7 @@ Public Class BLRepairInstallation
         MissingFileCheck()
 
         bgwCalcMD5.ReportProgress(0)
-        CalCulateFiles(gameLocation)
+        CalculateFiles(gameLocation)
         RaiseEvent RepairReportStatus("File check 1: started")
         CheckFiles(gameLocation)
         RaiseEvent RepairReportStatus("File check 1: ended")
@@ -94,7 +94,7 @@ Public Class BLRepairInstallation
         _checkFilesCounter = 0
 
         If gameLocation <> _objBLVirtualization.Rewrite(gameLocation) Then
-            CalCulateFiles(_objBLVirtualization.Rewrite(gameLocation))
+            CalculateFiles(_objBLVirtualization.Rewrite(gameLocation))
             bgwCalcMD5.ReportProgress(0)
 
             RaiseEvent RepairReportStatus("File check 2: started")
@@ -104,7 +104,7 @@ Public Class BLRepairInstallation
 
     End Sub
 
-    Private Sub CalCulateFiles(ByVal DirPath As String)
+    Private Sub CalculateFiles(ByVal DirPath As String)
 
         Dim filesPath As String
         Dim subDirPath As String
@@ -116,7 +116,7 @@ Public Class BLRepairInstallation
             _allFiles += 1
         Next
         For Each subDirPath In dirTemp
-            CalCulateFiles(subDirPath)
+            CalculateFiles(subDirPath)
         Next
 
     End Sub
@@ -124,10 +124,9 @@ Public Class BLRepairInstallation
     Private Sub MissingFileCheck()
 
         Dim i As Integer
-        Dim xml As Boolean = True
         Dim fileURL As String
         Dim filePath As String
-        Dim quote As String = Chr(34)
+        Dim quote As String = ControlChars.Quote
 
         RaiseEvent RepairReportStatus("Missing file check: started")
         For i = 0 To _dvData.Count - 1
@@ -141,8 +140,6 @@ Public Class BLRepairInstallation
             fileURL = fileURL.Replace(quote, "'")
 
             If File.Exists(filePath) = False Then
-
-                xml = False
 
                 _files.Add(New BLFile(_dvData.Item(i).Item("name").ToString.Replace(quote, "'"), filePath, fileURL, Convert.ToString(_dvData.Item(i).Item("md5"))))
 
@@ -192,7 +189,7 @@ Public Class BLRepairInstallation
         Dim fileURL As String
         Dim boolXML As Boolean
         Dim xmlIndex As Integer
-        Dim quote As String = Chr(34)
+        Dim quote As String = ControlChars.Quote
         Dim ignoreExtension As Boolean = False
 
         For Each filesPath In filesTemp
@@ -319,11 +316,11 @@ Public Class BLRepairInstallation
 
     End Sub
 
-    Private Sub bgrLongProcess_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bgwCalcMD5.ProgressChanged
+    Private Sub bgwCalcMD5_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bgwCalcMD5.ProgressChanged
         RaiseEvent RepairReportProgress(e.ProgressPercentage)
     End Sub
 
-    Private Sub bgrLongProcess_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwCalcMD5.RunWorkerCompleted
+    Private Sub bgwCalcMD5_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwCalcMD5.RunWorkerCompleted
         If e.Error IsNot Nothing Then RaiseEvent RepairError(e.Error)
         _completedCheckingFiles = True
     End Sub

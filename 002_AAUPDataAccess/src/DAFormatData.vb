@@ -44,7 +44,7 @@ Public Class DAFormatData
     Public Function ReformatXmlDocument(ByVal data As String) As XmlDocument
         ' Only the children of top-level elements are scanned; deeper server elements are left as
         ' they are.
-        Dim doc As System.Xml.XmlNode = Nothing
+        Dim previousRule As System.Xml.XmlNode = Nothing
         Dim xmlDoc As New Xml.XmlDocument()
         Dim down As Boolean = False
         Dim toRemove As New ArrayList()
@@ -52,8 +52,6 @@ Public Class DAFormatData
 
         For Each node As Xml.XmlNode In xmlDoc.ChildNodes
             If node.NodeType = XmlNodeType.Element Then
-                Dim upperNode As Integer = node.ChildNodes.Count
-
                 For Each subNode As Xml.XmlNode In node
 
                     If subNode.Name = "server" Then
@@ -65,7 +63,7 @@ Public Class DAFormatData
 
                         For i = 0 To subNode.Attributes.Count - 1
                             ' The match ignores case, and the first match decides.
-                            If subNode.Attributes.Item(i).Value.ToString.ToLower = "down" Or subNode.Attributes.Item(i).Value.ToString.ToLower = "timeout" Then
+                            If subNode.Attributes.Item(i).Value.ToLower = "down" Or subNode.Attributes.Item(i).Value.ToLower = "timeout" Then
                                 toRemove.Add(subNode)
                                 down = True
                                 Exit For
@@ -86,25 +84,25 @@ Public Class DAFormatData
                                     Exit For
                                 ElseIf subSubNode.Name = "rules" Then
                                     ' add an element named after each rule
-                                    doc = Nothing
+                                    previousRule = Nothing
                                     For Each rule As Xml.XmlNode In subSubNode.ChildNodes
 
                                         If rule.Name = "rule" Then
                                             ' For example, rule name="maxplayers" with text 24
                                             ' gains a sibling maxplayers element holding 24. An
                                             ' attribute value that is not a valid XML name throws.
-                                            Dim newRules As System.Xml.XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, rule.Attributes.Item(0).Value.ToString, "")
+                                            Dim newRules As System.Xml.XmlNode = xmlDoc.CreateNode(XmlNodeType.Element, rule.Attributes.Item(0).Value, "")
                                             newRules.InnerText = rule.InnerText
                                             ' The new element is not named "rule", so the loop
                                             ' skips it.
                                             subSubNode.InsertAfter(newRules, rule)
                                             ' The rule before this one is removed now; removing
                                             ' this one would end the loop.
-                                            If doc IsNot Nothing Then subSubNode.RemoveChild(doc)
-                                            doc = rule
+                                            If previousRule IsNot Nothing Then subSubNode.RemoveChild(previousRule)
+                                            previousRule = rule
                                         End If
                                     Next
-                                    If doc IsNot Nothing Then subSubNode.RemoveChild(doc)
+                                    If previousRule IsNot Nothing Then subSubNode.RemoveChild(previousRule)
 
                                 End If
 

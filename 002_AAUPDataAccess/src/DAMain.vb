@@ -40,19 +40,16 @@ Public Class DAMain
         ' Each call to Proxy() reads the registry again and builds its own WebProxy, or returns
         ' Nothing when no proxy is configured.
         web.Proxy = proxy.Proxy
-        ' 1 converts to True.
-        web.PreAuthenticate = 1
+        web.PreAuthenticate = True
 
         _privateWebService.Proxy = proxy.Proxy
-        _privateWebService.PreAuthenticate = 1
+        _privateWebService.PreAuthenticate = True
 
     End Sub
 
 
     Function Login(ByVal username As String, ByVal password As String) As Integer
-        Dim toReturn As Integer = 0
-        toReturn = _privateWebService.Login(username, password)
-        Return toReturn
+        Return _privateWebService.Login(username, password)
     End Function
 
     ''' <summary>
