@@ -386,7 +386,7 @@ namespace aaup_gui
 
                 btnStartRepair.Content = "Update";
                 TabRepair.Header = "Update America's Army";
-                label15.Content = "Update Progress:";
+                lblOverallProgress.Content = "Update Progress:";
             }
             else if (Menu_EInstall.IsChecked && item == Menu_EInstall)
             {
@@ -394,7 +394,7 @@ namespace aaup_gui
 
                 btnStartRepair.Content = "Install";
                 TabRepair.Header = "Install America's Army";
-                label15.Content = "Installation Progress:";
+                lblOverallProgress.Content = "Installation Progress:";
             }
             else
             {
@@ -403,7 +403,7 @@ namespace aaup_gui
 
                 btnStartRepair.Content = "Repair Installation";
                 TabRepair.Header = "Repair America's Army";
-                label15.Content = "Checking files:";
+                lblOverallProgress.Content = "Checking files:";
             }
         }
 
@@ -1065,7 +1065,7 @@ namespace aaup_gui
             }
         }
 
-        private void button1_Click(object sender, RoutedEventArgs e)
+        private void btnSearch_Click(object sender, RoutedEventArgs e)
         {
             // A username is required. The game log at the found location is searched with the
             // username and "kick notification", solutions are looked up for the messages found,
